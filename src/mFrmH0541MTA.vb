@@ -11,7 +11,7 @@ Public Class mFrmH0541MTA
     ''' The path starts with a backslash because it is appended directly to a folder path.
     ''' </summary>
     Private mstr画面定義_File As String = "\INI\H0541MTA_価格変更CSV作成.xml"
-    Private mstrXml画面定義_File As String
+    Friend mstrXml画面定義_File As String
     '******************************************************************************
     Dim Shift_JIS As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
     Public mXml画面定義 As XmlData = New XmlData
@@ -348,6 +348,8 @@ Public Class mFrmH0541MTA
             ' ShowDialog blocks until the print-range form closes. This hidden host form is then
             ' closed as well.
             .ShowDialog()
+            ' Mono does not close a disabled form, so the host is enabled before it closes.
+            Enabled = True
             Close()
         End With
     End Sub
