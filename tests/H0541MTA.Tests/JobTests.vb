@@ -10,7 +10,6 @@ Public Class JobTests
     Public Sub 起動_設定とマスターを読み画面定義を作り範囲ダイアログを出す()
         subData()
         subIni()
-        IO.File.Delete(strDef)
         subStart(Sub(frm)
                      Assert.Equal("価格変更CSV作成", frm.Text)
                      Assert.Equal("H0541MTA", frm.CntHP.mcntHP_NAME(1))
@@ -71,7 +70,6 @@ Public Class JobTests
 
         subData()
         subIni()
-        IO.File.Delete(strDef)
         subStart(Sub(frm)
                      gdicModal("FrmH0541MTA_設定") = Sub(frmSet)
                                                        Dim txtB As TextBox = fncField(frmSet, "mtxt値")(intB)

@@ -16,11 +16,12 @@ Friend Module TestHost
     Friend ReadOnly Shift_JIS As Text.Encoding = Text.Encoding.GetEncoding("Shift_JIS")
     Private Const ALL As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
 
-    '開いたモーダルフォームの型名ごとの操作（操作のない型は閉じる）と、開いたフォームの記録
+    '次に開くモーダルフォームの型名ごとの操作（一度だけ。操作のない型は閉じる）と、開いたフォームの記録
     Friend gdicModal As New Dictionary(Of String, Action(Of Form))
     Friend glstModal As New List(Of String)
 
     '初期設定ファイル（同梱のものの接続先をテスト用データベースにし、strReplace を "元|先" で置換）
+    'と、既定の画面定義（ファイルを消し、起動時に作らせる）
     Friend Sub subIni(ParamArray strReplace() As String)
         Dim strXml As String = IO.File.ReadAllText(Application.StartupPath & "\初期設定.shipped.xml")
         strXml = Text.RegularExpressions.Regex.Replace(strXml, "<Xmlオラクル>.*</Xmlオラクル>",
@@ -29,6 +30,7 @@ Friend Module TestHost
             strXml = strXml.Replace(Split(strRep, "|")(0), Split(strRep, "|")(1))
         Next
         IO.File.WriteAllText(strINI & "初期設定.xml", strXml)
+        IO.File.Delete(strDef)
     End Sub
 
     Friend Sub subSQL(ParamArray strSQL() As String)
@@ -42,18 +44,18 @@ Friend Module TestHost
         End Using
     End Sub
 
-    '基本データ：会社1の商品（店舗1～3・部門10/20/99・削除済み1件）と会社2の商品、税率、部門、システム
+    '基本データ：会社1の商品（店舗1～3・部門10/20/99・削除済み1件、順不同）と会社2の商品、税率、部門、システム
     Friend Sub subData()
         subSQL("TRUNCATE SYOHN, BUMON, SNAME, SYSTM, TAXMF",
             "INSERT INTO TAXMF VALUES (1,20140401,5),(1,20191001,8),(1,29991231,9),(2,20191001,10)",
             "INSERT INTO BUMON VALUES (1,10,'食品',1),(1,20,'日用品',2),(2,10,'他社',1)",
             "INSERT INTO SYSTM VALUES (1,4,20)",
             "INSERT INTO SNAME VALUES (1,999,79,3)",
-            "INSERT INTO SYOHN VALUES (1,1,1001,'おにぎり',10,1,80,86.4,120,129.6,1,120,132,2,0,20240105)," &
-            "(1,1,1002,'洗剤',20,1,200,220,300,330,2,300,324,1,0,20240210)," &
+            "INSERT INTO SYOHN VALUES (1,3,1005,'パン',10,1,90,97.2,150,162,1,150,165,2,0,20250101)," &
             "(1,2,1003,'消しゴム',99,1,50,55,100,110,3,100,110,0,0,20240301)," &
+            "(1,1,1002,'洗剤',20,1,200,220,300,330,2,300,324,1,0,20240210)," &
+            "(1,1,1001,'おにぎり',10,1,80,86.4,120,129.6,1,120,132,2,0,20240105)," &
             "(1,2,1004,'削除品',10,1,50,55,100,110,1,100,110,1,20240401,20240301)," &
-            "(1,3,1005,'パン',10,1,90,97.2,150,162,1,150,165,2,0,20250101)," &
             "(2,1,1006,'他社品',10,1,90,97.2,150,162,1,150,165,2,0,20240105)")
     End Sub
 
@@ -88,7 +90,9 @@ Friend Module TestHost
                                           If frmOpen IsNot frmDialog AndAlso Not TypeOf frmOpen Is mFrmH0541MTA AndAlso frmOpen.Visible Then
                                               glstModal.Add(frmOpen.GetType().Name)
                                               Try
-                                                  gdicModal(frmOpen.GetType().Name)(frmOpen)
+                                                  Dim actModal As Action(Of Form) = gdicModal(frmOpen.GetType().Name)
+                                                  gdicModal.Remove(frmOpen.GetType().Name)
+                                                  actModal(frmOpen)
                                               Catch ex As Exception
                                                   If Not TypeOf ex Is KeyNotFoundException Then exErr = ex
                                                   frmOpen.Close()
@@ -135,6 +139,12 @@ Friend Module TestHost
 
     Friend Function fncField(ByVal obj As Object, ByVal strName As String) As Object
         Return obj.GetType().GetField(strName, ALL).GetValue(obj)
+    End Function
+
+    '抽出を実行し、抽出した商品コードを返す
+    Friend Function fnc抽出() As Long()
+        Assert.True(fncCall(frmHost, "Fncデータ取得実行"))
+        Return gdtbMain.Rows.Cast(Of DataRow)().Select(Function(r) CLng(r("SYOHN"))).ToArray()
     End Function
 
     Friend Function fncMsg(ByVal intNo As Integer) As String
