@@ -27,7 +27,6 @@ Public Class Frmプリント範囲
     Public txt店舗From As NnsTextBox.NnsTextBox
     Public txt店舗To As NnsTextBox.NnsTextBox
     Public txt日付From As NnsTextBox.NnsTextBox
-    Public txt日付To As NnsTextBox.NnsTextBox
     Public txt分類From As NnsTextBox.NnsTextBox
     Public txt分類To As NnsTextBox.NnsTextBox
     Public txt部門From As NnsTextBox.NnsTextBox
@@ -74,7 +73,7 @@ Public Class Frmプリント範囲
             Me.Controls.AddRange(New Control() {mlbl項目(intI), mtxtFrom(intI), mtxtTo(intI)})
         Next
         txt店舗From = mtxtFrom(1) : txt店舗To = mtxtTo(1)
-        txt日付From = mtxtFrom(3) : txt日付To = mtxtTo(3)
+        txt日付From = mtxtFrom(3)
         txt分類From = mtxtFrom(5) : txt分類To = mtxtTo(5)
         txt部門From = mtxtFrom(6) : txt部門To = mtxtTo(6)
         txt年月日From = mtxtFrom(20) : txt年月日To = mtxtTo(20)
