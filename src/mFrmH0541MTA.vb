@@ -1140,7 +1140,7 @@ Public Class mFrmH0541MTA
                 strCSV_Out = strCSV_Out & Format(CLng(w_row("SYOHN")), "0") & ","              '商品コード
                 strCSV_Out = strCSV_Out & CStr(w_row("SNM")) & ","                             '商品名称
 
-                strCSV_Out = strCSV_Out & Format(CInt(w_row("CD")), "0") & ","                 'コード
+                strCSV_Out = strCSV_Out & Format(CLng(w_row("CD")), "0") & ","                 'コード
                 ' The start date field is always written empty; the column itself is kept so the
                 ' fields still line up with the header.
                 strCSV_Out = strCSV_Out & ","                                                  '開始日付
@@ -1204,7 +1204,7 @@ Public Class mFrmH0541MTA
         gdtbMain.Columns.Add("BUMON", GetType(Integer)).DefaultValue = 0                  '部門コード
         gdtbMain.Columns.Add("BNM", GetType(String)).DefaultValue = ""                   '部門名称
         gdtbMain.Columns.Add("SNM", GetType(String)).DefaultValue = ""                   '商品名称
-        gdtbMain.Columns.Add("CD", GetType(Integer)).DefaultValue = 0                      'コード
+        gdtbMain.Columns.Add("CD", GetType(Long)).DefaultValue = 0                         'コード
         gdtbMain.Columns.Add("STRDATE", GetType(Integer)).DefaultValue = 0                  '開始日付
         gdtbMain.Columns.Add("URITAX", GetType(Integer)).DefaultValue = 0                   '売上税区分
         gdtbMain.Columns.Add("DKIN", GetType(Decimal)).DefaultValue = 0                   '原価(抜き)
@@ -1290,6 +1290,7 @@ Public Class mFrmH0541MTA
                 ' A column name returned by the query must match a column added in
                 ' subMainDataTable_Set, or its value does not reach the CSV.
                 strSQL = strSQL & "  ,Coalesce(A.CD      ,0   ) as SYOHN "
+                strSQL = strSQL & "  ,Coalesce(A.CD      ,0   ) as CD    "
                 strSQL = strSQL & "  ,Coalesce(B.CD      ,0   ) as BUMON "
                 strSQL = strSQL & "  ,Coalesce(B.NM      ,' ' ) as BNM "
                 strSQL = strSQL & "  ,Coalesce(A.NM      ,' ' ) as SNM "
@@ -1478,6 +1479,7 @@ Public Class mFrmH0541MTA
 
                     Frm設定 = New FrmH0541MTA_設定
                     Frm設定.ShowDialog()
+                    Frm設定.Dispose()
                     Frm設定 = Nothing
                     .CntFP.cntsubFP_Disp(1)
 
