@@ -133,7 +133,7 @@ Public Class mFrmH0541MTA
         gintIni端末 = gobjCommDB.Xml初期設定.Xml端末
         gstrIni端末名称 = gobjCommDB.Xml初期設定.Xml端末名称
         glngIni担当者 = gobjCommDB.Xml初期設定.Xml担当者
-        gintInt複数起動 = gobjCommDB.Xml初期設定.Xml複数起動
+        gintIni複数起動 = gobjCommDB.Xml初期設定.Xml複数起動
         gstrIniオラクル = gobjCommDB.Xml初期設定.Xmlオラクル
         gstrIniCSV_READ_PATH = gobjCommDB.Xml初期設定.XmlCSV_READ_PATH
         gstrIniCSV_READ_PATHLast = gobjCommDB.Xml初期設定.XmlCSV_READ_PATHLast
@@ -357,11 +357,11 @@ Public Class mFrmH0541MTA
 
         ' No first command value means processing type 0. Val turns a non-numeric value into 0 as
         ' well.
-        If gudtCommandData(1).mstrConnand = "" Then
+        If gudtCommandData(1).mstrCommand = "" Then
             '初期表示
             gint処理タイプ = 0
         Else
-            gint処理タイプ = Val(gudtCommandData(1).mstrConnand)
+            gint処理タイプ = Val(gudtCommandData(1).mstrCommand)
         End If
 
     End Sub
@@ -770,15 +770,15 @@ Public Class mFrmH0541MTA
         For intI = 0 To strData.GetUpperBound(0)
             Select Case intI
                 Case 0
-                    gudtCommandData(1).mstrConnand = strData(0)
+                    gudtCommandData(1).mstrCommand = strData(0)
                 Case 1
-                    gudtCommandData(2).mstrConnand = strData(1)
+                    gudtCommandData(2).mstrCommand = strData(1)
                 Case 2
-                    gudtCommandData(3).mstrConnand = strData(2)
+                    gudtCommandData(3).mstrCommand = strData(2)
                 Case 3
-                    gudtCommandData(4).mstrConnand = strData(3)
+                    gudtCommandData(4).mstrCommand = strData(3)
                 Case 4
-                    gudtCommandData(5).mstrConnand = strData(4)
+                    gudtCommandData(5).mstrCommand = strData(4)
             End Select
 
         Next
@@ -1276,7 +1276,7 @@ Public Class mFrmH0541MTA
                     ' Convert.ToInt32 turns each rate into a whole number before it goes into the
                     ' SQL. Today's date is passed as an eight-digit yyyyMMdd integer.
                     gintTaxRate1 = Convert.ToInt32(.GetTaxInfo(1, CInt(Format(Now, "yyyyMMdd"))).RITU)
-                    ginttaxRate2 = Convert.ToInt32(.GetTaxInfo(2, CInt(Format(Now, "yyyyMMdd"))).RITU)
+                    gintTaxRate2 = Convert.ToInt32(.GetTaxInfo(2, CInt(Format(Now, "yyyyMMdd"))).RITU)
                 End With
             End If
 
@@ -1304,7 +1304,7 @@ Public Class mFrmH0541MTA
                 ' integers. TAXNO 1 takes the first rate, TAXNO 2 takes the second, and any other
                 ' value, including NULL, gives 0.
                 strSQL = strSQL & "     When Coalesce(A.TAXNO  , 0 ) = 1 THEN " & gintTaxRate1
-                strSQL = strSQL & "     When Coalesce(A.TAXNO  , 0 ) = 2 THEN " & ginttaxRate2
+                strSQL = strSQL & "     When Coalesce(A.TAXNO  , 0 ) = 2 THEN " & gintTaxRate2
                 strSQL = strSQL & "     Else  0 "
                 strSQL = strSQL & "  END as TAXRATE1 "
                 strSQL = strSQL & "  ,Coalesce(A.UKIN_K2 ,0   ) as UKIN_K2 "
@@ -1312,7 +1312,7 @@ Public Class mFrmH0541MTA
                 strSQL = strSQL & " ,CASE  "
                 ' TAXRATE2 uses the same two rates, chosen by TAXNO2 instead of TAXNO.
                 strSQL = strSQL & "     When Coalesce(A.TAXNO2 , 0 ) = 1 THEN " & gintTaxRate1
-                strSQL = strSQL & "     When Coalesce(A.TAXNO2 , 0 ) = 2 THEN " & ginttaxRate2
+                strSQL = strSQL & "     When Coalesce(A.TAXNO2 , 0 ) = 2 THEN " & gintTaxRate2
                 strSQL = strSQL & "     Else  0 "
                 strSQL = strSQL & "  END as TAXRATE2 "
                 strSQL = strSQL & "  FROM SYOHN A "

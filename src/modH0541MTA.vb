@@ -64,7 +64,7 @@ Public Module modH0541MTA
     Public gintIni端末 As Integer
     Public gstrIni端末名称 As String
     Public glngIni担当者 As Long
-    Public gintInt複数起動 As Integer
+    Public gintIni複数起動 As Integer
     Public gstrIniオラクル As String
     Public gstrIniCSV_READ_PATH As String
     Public gstrIniCSV_READ_PATHLast As String
@@ -99,7 +99,7 @@ Public Module modH0541MTA
     Public gintDateS As Integer
     Public gintDateE As Integer
     Public gintTaxRate1 As Integer
-    Public ginttaxRate2 As Integer
+    Public gintTaxRate2 As Integer
 
     '-------------------------------------------------------------------------------
     '   画面定義
@@ -217,7 +217,7 @@ Public Module modH0541MTA
     End Structure
 
     Public Structure udtCommandData
-        Public mstrConnand As String
+        Public mstrCommand As String
     End Structure
 
 End Module

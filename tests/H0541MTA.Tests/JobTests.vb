@@ -138,7 +138,7 @@ Public Class JobTests
                      fncCall(frmHost, "subXml_to_項目Data")
                      fncCall(frmHost, "subCommand_処理")
                      Assert.Equal(2, gint処理タイプ)
-                     Assert.Equal("B", gudtCommandData(2).mstrConnand)
+                     Assert.Equal("B", gudtCommandData(2).mstrCommand)
                  End Sub)
     End Sub
 
