@@ -967,7 +967,6 @@ Public Class mFrmH0541MTA
     End Sub
     Private Sub subＣＳＶ書出処理()
 
-        Dim strFileName As String
         Dim intStatus As Integer
 
         With gobjCommDB
@@ -994,7 +993,6 @@ Public Class mFrmH0541MTA
 
         gobjCommDB.pfcCSV_Write_Main()
 
-        strFileName = gobjCommDB.mstrCSV_Write_File_Name
         intStatus = gobjCommDB.mintCSV_Write_Status
 
         ' Status 0 means a file was chosen. 1 and 2 report a missing or invalid name, and any
@@ -1535,7 +1533,6 @@ Public Class mFrmH0541MTA
     Private Function subPDFFile_Out() As Integer
 
 
-        Dim strFileName As String
         Dim intStatus As Integer
 
         gobjCommDB.mstrCSV_Write_Title = Replace(Replace(gHeaderTitle, "　", ""), " ", "") & "ＰＤＦ書出し"
@@ -1546,7 +1543,6 @@ Public Class mFrmH0541MTA
 
         gobjCommDB.pfcCSV_Write_Main()
 
-        strFileName = gobjCommDB.mstrCSV_Write_File_Name
         intStatus = gobjCommDB.mintCSV_Write_Status
 
         Select Case intStatus
