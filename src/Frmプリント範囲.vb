@@ -206,7 +206,7 @@ Public Class Frmプリント範囲
     Private Sub sub選択_Chg(ByVal sender As Object, ByVal e As EventArgs)
         Dim intK As Integer = sender.Tag
 
-        Select Case CStr(IIf(TypeOf sender Is RadioButton, "Rbn", "Chk")) & sender.Parent.Tag
+        Select Case If(TypeOf sender Is RadioButton, "Rbn", "Chk") & sender.Parent.Tag
             Case "Rbn1" : RaiseEvent Frmプリント範囲_Rbn1Chg(intK)
             Case "Rbn2" : RaiseEvent Frmプリント範囲_Rbn2Chg(intK)
             Case "Rbn3" : RaiseEvent Frmプリント範囲_Rbn3Chg(intK)
